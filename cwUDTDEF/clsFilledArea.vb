@@ -1,0 +1,3 @@
+Public Class clsFilledArea
+    Inherits clsBaseComponent
+End Class

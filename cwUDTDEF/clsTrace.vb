@@ -1,0 +1,3 @@
+Public Class clsTrace
+    Inherits clsBaseComponent
+End Class
