@@ -5,6 +5,8 @@
 Public Class clsUDTIDF4Tests
     Private Shared Function Export(ByVal objRevisions As clsECADRevisions, Optional ByVal Units As Integer = 0) As String()
         clsOptions.Instance.ExportUnits = Units
+        ' Numbers are written in the current culture; the expected lines use a decimal point.
+        Threading.Thread.CurrentThread.CurrentCulture = Globalization.CultureInfo.InvariantCulture
         Dim FileName As String = Path.GetTempFileName()
         Assert.True(New clsUDTIDF4().UDTtoIDF4file(objRevisions, FileName))
         Dim Lines As String() = File.ReadAllLines(FileName).Select(Function(l) l.Trim()).ToArray()
