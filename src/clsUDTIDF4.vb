@@ -17,6 +17,10 @@ Public Class clsUDTIDF4
     ''' </summary>
     Private ConvFactor As Double
     Private AutoID As Integer = 1000
+    ''' <summary>
+    ''' Set when WriteComponent_Part could not write a part, so that the export returns False.
+    ''' </summary>
+    Private PartFailed As Boolean = False
     Public Function UDTtoIDF4file(ByRef objRevisions As clsECADRevisions, ByVal FileName As String) As Boolean
 
         ' An ExportUnits value of 0 selects millimetres and any other value selects inches. The
@@ -28,152 +32,156 @@ Public Class clsUDTIDF4
             strUnits = "INCH"
             ConvFactor = 25.4
         End If
-        ' False overwrites any existing file. The writer is only closed on the normal path through
-        ' this function, and exceptions from the writer reach the caller.
+        ' False overwrites any existing file. The writer is closed on every path out of this
+        ' function, and exceptions from the writer reach the caller.
         objFileWriter = New StreamWriter(FileName, False)
+        PartFailed = False
+        Try
 
-        WriteLine("/******************/")
-        WriteLine("/*  IDF 4.0 File  */")
-        WriteLine("/******************/")
-        WriteIDF_Header(objRevisions)
+            WriteLine("/******************/")
+            WriteLine("/*  IDF 4.0 File  */")
+            WriteLine("/******************/")
+            WriteIDF_Header(objRevisions)
 
-        'Write the Board and Components in the assembly section
-        If objRevisions.objECAD.Boards(0).nComponents > 0 Then
-            WriteLine("/**********************/")
-            WriteLine("/* Assemblies Section */")
-            WriteLine("/**********************/")
-            WriteLine("")
-            WriteLine("Assemblies")
-            ' Nesting pattern used throughout: TabOut before the opening parenthesis, and TabIn
-            ' after the matching close, so "(" is indented one level deeper than its keyword.
-            TabOut()
-            WriteLine("(")
+            'Write the Board and Components in the assembly section
+            If objRevisions.objECAD.Boards(0).nComponents > 0 Then
+                WriteLine("/**********************/")
+                WriteLine("/* Assemblies Section */")
+                WriteLine("/**********************/")
+                WriteLine("")
+                WriteLine("Assemblies")
+                ' Nesting pattern used throughout: TabOut before the opening parenthesis, and TabIn
+                ' after the matching close, so "(" is indented one level deeper than its keyword.
+                TabOut()
+                WriteLine("(")
 
-            WriteLine("")
-            WriteLine("/*****************************/")
-            WriteLine("/* Board Assembly Definition */")
-            WriteLine("/*****************************/")
+                WriteLine("")
+                WriteLine("/*****************************/")
+                WriteLine("/* Board Assembly Definition */")
+                WriteLine("/*****************************/")
 
-            WriteLine("")
-            WriteLine("Board_Assembly")
-            TabOut()
-            WriteLine("(")
-            WriteLine("Entity_ID (" + GetID() + "),")
-            WriteLine("Assy_Name (""Board_Assembly""),")
-            WriteLine("Part_Number (""Board_Assembly""),")
-            WriteLine("Units (""Global""),")
-            WriteLine("Type (""Traditional""),")
-
-            WriteLine("")
-            WriteLine("Board_Inst")
-            TabOut()
-            WriteLine("(")
-            WriteLine("Board_Part_Instance")
-            TabOut()
-            WriteLine("( " + vbTab + vbTab + vbTab + "/* Board Part Instance */")
-
-
-            ' A stored board-instance ID is reused so that the entity keeps its identity across
-            ' exports. A fresh ID is generated only when none is stored.
-            If objRevisions.objECAD.Boards(0).Instances(0).ID = "" Then
+                WriteLine("")
+                WriteLine("Board_Assembly")
+                TabOut()
+                WriteLine("(")
                 WriteLine("Entity_ID (" + GetID() + "),")
-            Else
-                WriteLine("Entity_ID (" + objRevisions.objECAD.Boards(0).Instances(0).ID + "),")
-            End If
-            If objRevisions.objECAD.Boards(0).Name = "" Then
-                WriteLine("Part_Name (""Board_Part"")")
-            Else
-                WriteLine("Part_Name (""" + objRevisions.objECAD.Boards(0).Name + """),")
+                WriteLine("Assy_Name (""Board_Assembly""),")
+                WriteLine("Part_Number (""Board_Assembly""),")
+                WriteLine("Units (""Global""),")
+                WriteLine("Type (""Traditional""),")
+
+                WriteLine("")
+                WriteLine("Board_Inst")
+                TabOut()
+                WriteLine("(")
+                WriteLine("Board_Part_Instance")
+                TabOut()
+                WriteLine("( " + vbTab + vbTab + vbTab + "/* Board Part Instance */")
+
+
+                ' A stored board-instance ID is reused so that the entity keeps its identity across
+                ' exports. A fresh ID is generated only when none is stored.
+                If objRevisions.objECAD.Boards(0).Instances(0).ID = "" Then
+                    WriteLine("Entity_ID (" + GetID() + "),")
+                Else
+                    WriteLine("Entity_ID (" + objRevisions.objECAD.Boards(0).Instances(0).ID + "),")
+                End If
+                If objRevisions.objECAD.Boards(0).Name = "" Then
+                    WriteLine("Part_Name (""Board_Part""),")
+                Else
+                    WriteLine("Part_Name (""" + objRevisions.objECAD.Boards(0).Name + """),")
+                End If
+
+                If objRevisions.objECAD.Boards(0).Instances(0).PartNumber <> "" Then
+                    WriteLine("Part_Number (""" + objRevisions.objECAD.Boards(0).Instances(0).PartNumber + """),")
+                End If
+                WriteLine("Refdes (""Unassigned""),")
+                WriteLine("XY_Loc (0.0, 0.0),")
+                WriteLine("Rotation(0.0)")
+                WriteLine("); " + vbTab + vbTab + vbTab + "    /* End Board_Part_Instance */")
+                TabIn()
+                WriteLine("),")
+                WriteLine("")
+                TabIn()
+
+                WriteLine("Comp_Insts")
+                TabOut()
+                WriteLine("(")
+                ' One Electrical_Part_Instance block is written per instance of each component,
+                ' including mechanical components. Those get the Refdes "Unassigned" instead of their
+                ' own.
+                For i As Integer = 0 To objRevisions.objECAD.Boards(0).nComponents - 1
+                    For j As Integer = 0 To objRevisions.objECAD.Boards(0).Components(i).nInstances - 1
+                        WriteLine("Electrical_Part_Instance")
+                        TabOut()
+                        WriteLine("(                    /* " + objRevisions.objECAD.Boards(0).Components(i).Instances(j).RefDes + " - Electrical_Part_Instance */")
+                        WriteLine("Entity_ID (" + GetID() + "),")
+                        WriteLine("Part_Name (""" + objRevisions.objECAD.Boards(0).Components(i).Name + """),")
+                        WriteLine("Part_Number (""" + objRevisions.objECAD.Boards(0).Components(i).Instances(j).PartNumber + """),")
+                        WriteLine("In_BOM (""True""),")
+                        If objRevisions.objECAD.Boards(0).Components(i).Type = clsBaseComponent.ComponentType.Mechanical Then
+                            WriteLine("Refdes (""Unassigned""),")
+                        Else
+                            WriteLine("Refdes (""" + objRevisions.objECAD.Boards(0).Components(i).Instances(j).RefDes + """),")
+                        End If
+                        WriteLine("Lock (""None""),")
+                        ' Placement is converted to the export units. Rotation on the following line
+                        ' is written in the model's angle units, unconverted.
+                        WriteLine("XY_Loc (" + CStrInvariant(objRevisions.objECAD.Boards(0).Components(i).Instances(j).Xpos / ConvFactor) + ", " + CStrInvariant(objRevisions.objECAD.Boards(0).Components(i).Instances(j).Ypos / ConvFactor) + "),")
+                        If objRevisions.objECAD.Boards(0).Components(i).Instances(j).OnTop = True Then
+                            WriteLine("Side (""Top""),")
+                        Else
+                            WriteLine("Side (""Bottom""),")
+                        End If
+                        WriteLine("Rotation (" + CStrInvariant(objRevisions.objECAD.Boards(0).Components(i).Instances(j).Rotation) + "),")
+                        WriteLine("Mnt_Offset (" + CStrInvariant(objRevisions.objECAD.Boards(0).Components(i).Instances(j).Zpos / ConvFactor) + ", " + CStrInvariant(objRevisions.objECAD.Boards(0).Components(i).Instances(j).Zpos / ConvFactor) + "),")
+                        WriteLine(");                   /* End Electrical_Part_Instance */")
+                        TabIn()
+                        WriteLine("")
+                    Next
+                Next
+                WriteLine(")                        /* End Comp Insts */")
+                TabIn()
+                WriteLine(")                        /* End Board_Assembly */")
+                TabIn()
+                WriteLine(")                        /* End Assemblies */")
+                ' This closes the Assemblies block. tabCount is back to the level it had before
+                ' "Assemblies".
+                TabIn()
             End If
 
-            If objRevisions.objECAD.Boards(0).Instances(0).PartNumber <> "" Then
-                WriteLine("Part_Number (""" + objRevisions.objECAD.Boards(0).Instances(0).PartNumber + """),")
-            End If
-            WriteLine("Refdes (""Unassigned""),")
-            WriteLine("XY_Loc (0.0, 0.0),")
-            WriteLine("Rotation(0.0)")
-            WriteLine("); " + vbTab + vbTab + vbTab + "    /* End Board_Part_Instance */")
-            TabIn()
-            WriteLine("),")
             WriteLine("")
-            TabIn()
+            WriteLine("/*****************/")
+            WriteLine("/* Parts Section */")
+            WriteLine("/*****************/")
 
-            WriteLine("Comp_Insts")
+            WriteLine("")
+            WriteLine("Parts")
             TabOut()
             WriteLine("(")
-            ' One Electrical_Part_Instance block is written per instance of each component,
-            ' including mechanical components. Those get the Refdes "Unassigned" instead of their
-            ' own.
+
+            WriteLine("")
+            WriteLine("/*************************/")
+            WriteLine("/* Board Part Definition */")
+            WriteLine("/*************************/")
+            WriteLine("")
+            WriteBoard_Part(objRevisions)
+
+            ' Each component definition is written once, however many instances it has. Instances
+            ' refer to it by Part_Name.
             For i As Integer = 0 To objRevisions.objECAD.Boards(0).nComponents - 1
-                For j As Integer = 0 To objRevisions.objECAD.Boards(0).Components(i).nInstances - 1
-                    WriteLine("Electrical_Part_Instance")
-                    TabOut()
-                    WriteLine("(                    /* " + objRevisions.objECAD.Boards(0).Components(i).Instances(j).RefDes + " - Electrical_Part_Instance */")
-                    WriteLine("Entity_ID (" + GetID() + "),")
-                    WriteLine("Part_Name (""" + objRevisions.objECAD.Boards(0).Components(i).Name + """),")
-                    WriteLine("Part_Number (""" + objRevisions.objECAD.Boards(0).Components(i).Instances(j).PartNumber + """),")
-                    WriteLine("In_BOM (""True""),")
-                    If objRevisions.objECAD.Boards(0).Components(i).Type = clsBaseComponent.ComponentType.Mechanical Then
-                        WriteLine("Refdes (""Unassigned""),")
-                    Else
-                        WriteLine("Refdes (""" + objRevisions.objECAD.Boards(0).Components(i).Instances(j).RefDes + """),")
-                    End If
-                    WriteLine("Lock (""None""),")
-                    ' Placement is converted to the export units. Rotation on the following line
-                    ' is written in the model's angle units, unconverted.
-                    WriteLine("XY_Loc (" + CStr(objRevisions.objECAD.Boards(0).Components(i).Instances(j).Xpos / ConvFactor) + ", " + CStr(objRevisions.objECAD.Boards(0).Components(i).Instances(j).Ypos / ConvFactor) + "),")
-                    If objRevisions.objECAD.Boards(0).Components(i).Instances(j).OnTop = True Then
-                        WriteLine("Side (""Top""),")
-                    Else
-                        WriteLine("Side (""Bottom""),")
-                    End If
-                    WriteLine("Rotation (" + CStr(objRevisions.objECAD.Boards(0).Components(i).Instances(j).Rotation) + "),")
-                    WriteLine("Mnt_Offset (" + CStr(objRevisions.objECAD.Boards(0).Components(i).Instances(j).Zpos / ConvFactor) + ", " + CStr(objRevisions.objECAD.Boards(0).Components(i).Instances(j).Zpos / ConvFactor) + "),")
-                    WriteLine(");                   /* End Electrical_Part_Instance */")
-                    TabIn()
-                    WriteLine("")
-                Next
+                WriteComponent_Part(objRevisions.objECAD.Boards(0).Components(i))
             Next
-            WriteLine(")                        /* End Comp Insts */")
+
+            WriteLine(")                /* End Parts */")
             TabIn()
-            WriteLine(")                        /* End Board_Assembly */")
-            TabIn()
-            WriteLine(")                        /* End Assemblies */")
-            ' This closes the Assemblies block. tabCount is back to the level it had before
-            ' "Assemblies".
-            TabIn()
-        End If
-
-        WriteLine("")
-        WriteLine("/*****************/")
-        WriteLine("/* Parts Section */")
-        WriteLine("/*****************/")
-
-        WriteLine("")
-        WriteLine("Parts")
-        TabOut()
-        WriteLine("(")
-
-        WriteLine("")
-        WriteLine("/*************************/")
-        WriteLine("/* Board Part Definition */")
-        WriteLine("/*************************/")
-        WriteLine("")
-        WriteBoard_Part(objRevisions)
-
-        ' Each component definition is written once, however many instances it has. Instances
-        ' refer to it by Part_Name.
-        For i As Integer = 0 To objRevisions.objECAD.Boards(0).nComponents - 1
-            WriteComponent_Part(objRevisions.objECAD.Boards(0).Components(i))
-        Next
-
-        WriteLine(")                /* End Parts */")
-        TabIn()
-        ' Always returns True when the end is reached. Failures inside a component part are
-        ' reported by WriteComponent_Part and do not change the result.
-        objFileWriter.Close()
-        objFileWriter = Nothing
-        Return True
+            ' Returns False when a component part could not be written. WriteComponent_Part reports
+            ' the failure and the rest of the file is still written.
+            Return Not PartFailed
+        Finally
+            objFileWriter.Close()
+            objFileWriter = Nothing
+        End Try
 
     End Function
     Private Sub WriteIDF_Header(ByRef objRevisions As clsECADRevisions)
@@ -182,7 +190,7 @@ Public Class clsUDTIDF4
         WriteLine("(")
         WriteLine("Version (""V4.0""),")
         ' Uses the local clock and a fixed pattern, for example 2024/03/05.14:07:09 style output.
-        WriteLine("Creation_Date_Time (""" + Format(Now(), "yyyy/MM/dd.HH:mm:ss") + """),")
+        WriteLine("Creation_Date_Time (""" + Now().ToString("yyyy/MM/dd.HH:mm:ss", Globalization.CultureInfo.InvariantCulture) + """),")
         WriteLine("Owner_Name (""" + objRevisions.objECAD.OwnerName + """),")
         WriteLine("Owner_Phone (""" + objRevisions.objECAD.OwnerPhone + """),")
         WriteLine("Owner_EMail (""" + objRevisions.objECAD.OwnerEmail + """),")
@@ -289,7 +297,7 @@ Public Class clsUDTIDF4
         ' Written last in the header, after the entity lists, and taken from the unit choice made
         ' at the start of the export.
         WriteLine("Default_Units (""" + strUnits + """),")
-        WriteLine("Min_Res (" + CStr(objRevisions.objECAD.MinRes) + "),")
+        WriteLine("Min_Res (" + CStrInvariant(objRevisions.objECAD.MinRes) + "),")
         WriteLine("Notes(""" + objRevisions.Comment + """)")
         WriteLine(");       /*End of IDF_Header Section */")
         TabIn()
@@ -313,7 +321,7 @@ Public Class clsUDTIDF4
         End If
 
         If objRevisions.objECAD.Boards(0).Name = "" Then
-            WriteLine("Part_Name (""Board_Part"")")
+            WriteLine("Part_Name (""Board_Part""),")
         Else
             WriteLine("Part_Name (""" + objRevisions.objECAD.Boards(0).Name + """),")
         End If
@@ -515,10 +523,9 @@ Public Class clsUDTIDF4
         TabOut()
         WriteLine("(")
         WriteLine("Entity_ID (" + GetID() + "),")
-        ' The note text is written as it is, without added quotes.
-        WriteLine("Text_String (" + objNoteIn.Text + "),")
-        WriteLine("XY_Loc (" + CStr(objNoteIn.Xpos / ConvFactor) + ", " + CStr(objNoteIn.Ypos / ConvFactor) + "),")
-        WriteLine("Height (" + CStr(objNoteIn.Height / ConvFactor) + "),")
+        WriteLine("Text_String (""" + objNoteIn.Text + """),")
+        WriteLine("XY_Loc (" + CStrInvariant(objNoteIn.Xpos / ConvFactor) + ", " + CStrInvariant(objNoteIn.Ypos / ConvFactor) + "),")
+        WriteLine("Height (" + CStrInvariant(objNoteIn.Height / ConvFactor) + "),")
         WriteLine("Rotation (0.0),")
         WriteLine(")                        /* End Text */")
         TabIn()
@@ -596,8 +603,8 @@ Public Class clsUDTIDF4
             End If
             ' The pad position is written here, and the geometry in the block below is relative to
             ' it.
-            WriteLine("XY_Loc (" + CStr(objPad.Shape.Xpos / ConvFactor) + ", " + CStr(objPad.Shape.Ypos / ConvFactor) + "),")
-            WriteLine("Rotation (" + CStr(objPad.Shape.Rotation) + "),")
+            WriteLine("XY_Loc (" + CStrInvariant(objPad.Shape.Xpos / ConvFactor) + ", " + CStrInvariant(objPad.Shape.Ypos / ConvFactor) + "),")
+            WriteLine("Rotation (" + CStrInvariant(objPad.Shape.Rotation) + "),")
             WriteLine("Geometry")
             TabOut()
             WriteLine("(")
@@ -693,7 +700,7 @@ Public Class clsUDTIDF4
         WritePolycurve_Area(objExtrudeIn)
         WriteLine("),               /* End Outline */")
         TabIn()
-        WriteLine("Properties (KI_Comp_Height (" + CStr(objExtrudeIn.Height / ConvFactor) + ")),")
+        WriteLine("Properties (KI_Comp_Height (" + CStrInvariant(objExtrudeIn.Height / ConvFactor) + ")),")
         WriteLine(");               /* End Keepin */")
         TabIn()
     End Sub
@@ -712,7 +719,7 @@ Public Class clsUDTIDF4
         WritePolycurve_Area(objExtrudeIn)
         WriteLine("),               /* End Outline */")
         TabIn()
-        WriteLine("Properties (KO_Comp_Height (" + CStr(objExtrudeIn.Height / ConvFactor) + ")),")
+        WriteLine("Properties (KO_Comp_Height (" + CStrInvariant(objExtrudeIn.Height / ConvFactor) + ")),")
         WriteLine(");               /* End Keepout */")
         TabIn()
     End Sub
@@ -743,14 +750,14 @@ Public Class clsUDTIDF4
         WriteLine("XY_Loc (0.0, 0.0),")
         ' Radius = Diameter / 2 / ConvFactor. For example, 3.2 mm gives 1.6 in MM mode and about
         ' 0.063 in INCH mode.
-        WriteLine("Radius (" + CStr(objHole.Shape.Extrusions(0).LineSegments(0).Diameter / 2 / ConvFactor) + "),")
+        WriteLine("Radius (" + CStrInvariant(objHole.Shape.Extrusions(0).LineSegments(0).Diameter / 2 / ConvFactor) + "),")
         TabIn()
         WriteLine("),                   /* End Circle */")
         TabIn()
         WriteLine("),                   /* End Outline */")
-        WriteLine("XY_Loc (" + CStr(objHole.Xpos / ConvFactor) + ", " + CStr(objHole.Ypos / ConvFactor) + "),")
-        WriteLine("Rotation (0.0)")
-        WriteLine("Properties (Custom_Name (" + objHole.customName + ")),")
+        WriteLine("XY_Loc (" + CStrInvariant(objHole.Xpos / ConvFactor) + ", " + CStrInvariant(objHole.Ypos / ConvFactor) + "),")
+        WriteLine("Rotation (0.0),")
+        WriteLine("Properties (Custom_Name (""" + objHole.customName + """)),")
         WriteLine(");                  /* End Hole */")
         TabIn()
     End Sub
@@ -759,6 +766,7 @@ Public Class clsUDTIDF4
     ''' Electrical_Part and Shape, and only electrical parts get a Pins block.
     ''' </summary>
     Private Sub WriteComponent_Part(ByRef objComponent As clsComponent)
+        Dim PartTabCount As Integer = tabCount
         Try
 
             'First write the top level of the part
@@ -830,22 +838,26 @@ Public Class clsUDTIDF4
 
                         ' The pin position is the start point of the first segment of the pin's
                         ' first extrusion.
-                        WriteLine("XY_Loc (" + CStr(objComponent.Pins(i).Shape.Extrusions(0).LineSegments(0).x1 / ConvFactor) + ", " + CStr(objComponent.Pins(i).Shape.Extrusions(0).LineSegments(0).y1 / ConvFactor) + "),")
+                        WriteLine("XY_Loc (" + CStrInvariant(objComponent.Pins(i).Shape.Extrusions(0).LineSegments(0).x1 / ConvFactor) + ", " + CStrInvariant(objComponent.Pins(i).Shape.Extrusions(0).LineSegments(0).y1 / ConvFactor) + "),")
                         WriteLine(");                   /* End Pin */")
                         TabIn()
                     Next
                     TabIn()
-                    WriteLine(")                            /* End Pins */")
+                    WriteLine("),                           /* End Pins */")
                 End If
             End If
 
             'Write all the properties of the component
-            WriteLine("Properties (Part_Number (" + objComponent.PartNumber + ")),")
+            WriteLine("Properties (Part_Number (""" + objComponent.PartNumber + """)),")
 
 
             WriteLine(")                /* End Part */")
             TabIn()
         Catch ex As Exception
+            ' The part stays unfinished in the file. The indentation of what follows is restored
+            ' and the export returns False.
+            tabCount = PartTabCount
+            PartFailed = True
             MsgBox(ex.ToString)
         End Try
     End Sub
@@ -864,8 +876,8 @@ Public Class clsUDTIDF4
                 WriteLine("Entity_ID (" + GetID() + "),")
             End If
             ' zMax and zMin become the top and bottom heights, converted to export units.
-            WriteLine("Top_Height (" + CStr(objExtrudeIn.zMax / ConvFactor) + "),")
-            WriteLine("Bot_Height (" + CStr(objExtrudeIn.zMin / ConvFactor) + "),")
+            WriteLine("Top_Height (" + CStrInvariant(objExtrudeIn.zMax / ConvFactor) + "),")
+            WriteLine("Bot_Height (" + CStrInvariant(objExtrudeIn.zMin / ConvFactor) + "),")
             WriteLine("Outline")
             TabOut()
             WriteLine("(")
@@ -897,16 +909,16 @@ Public Class clsUDTIDF4
             ' of the segment that ends at it, taken from segment i - 1. The method reads
             ' LineSegments(0) unconditionally, so it needs at least one segment.
             If i = 0 Then
-                WriteLine(CStr(objExtrudeIn.LineSegments(i).x1 / ConvFactor) + ", " + CStr(objExtrudeIn.LineSegments(i).y1 / ConvFactor) + ", 0.0,")
+                WriteLine(CStrInvariant(objExtrudeIn.LineSegments(i).x1 / ConvFactor) + ", " + CStrInvariant(objExtrudeIn.LineSegments(i).y1 / ConvFactor) + ", 0.0,")
             Else
-                WriteLine(CStr(objExtrudeIn.LineSegments(i).x1 / ConvFactor) + ", " + CStr(objExtrudeIn.LineSegments(i).y1 / ConvFactor) + ", " + CStr(objExtrudeIn.LineSegments(i - 1).IncludeAngle) + ",")
+                WriteLine(CStrInvariant(objExtrudeIn.LineSegments(i).x1 / ConvFactor) + ", " + CStrInvariant(objExtrudeIn.LineSegments(i).y1 / ConvFactor) + ", " + CStrInvariant(objExtrudeIn.LineSegments(i - 1).IncludeAngle) + ",")
             End If
         Next
         ' After the loop, i equals nLineSegments because it is declared outside the For, so i - 1
         ' is the last segment. The closing vertex repeats the first point with the last segment's
         ' included angle. For three segments this gives four vertex lines, the last matching the
         ' first.
-        WriteLine(CStr(objExtrudeIn.LineSegments(0).x1 / ConvFactor) + ", " + CStr(objExtrudeIn.LineSegments(0).y1 / ConvFactor) + ", " + CStr(objExtrudeIn.LineSegments(i - 1).IncludeAngle))
+        WriteLine(CStrInvariant(objExtrudeIn.LineSegments(0).x1 / ConvFactor) + ", " + CStrInvariant(objExtrudeIn.LineSegments(0).y1 / ConvFactor) + ", " + CStrInvariant(objExtrudeIn.LineSegments(i - 1).IncludeAngle))
         WriteLine(")")
         TabIn()
         WriteLine(")        /* End Polycurve Area */")
@@ -919,7 +931,7 @@ Public Class clsUDTIDF4
         WriteLine("(")
         WriteLine("Entity_ID (" + GetID() + "),")
         WriteLine("Line_Font (""Solid""),")
-        WriteLine("Width (" + CStr(objExtrudeIn.LineWidth / ConvFactor) + "),")
+        WriteLine("Width (" + CStrInvariant(objExtrudeIn.LineWidth / ConvFactor) + "),")
         WriteLine("XY_Pts")
         TabOut()
         WriteLine("(")
@@ -927,10 +939,10 @@ Public Class clsUDTIDF4
         ' chained segments give n + 1 points. Only the last point has no trailing comma.
         For i As Integer = 0 To objExtrudeIn.nLineSegments - 1
             If i = objExtrudeIn.nLineSegments - 1 Then
-                WriteLine(CStr(objExtrudeIn.LineSegments(i).x1 / ConvFactor) + ", " + CStr(objExtrudeIn.LineSegments(i).y1 / ConvFactor) + ",")
-                WriteLine(CStr(objExtrudeIn.LineSegments(i).x2 / ConvFactor) + ", " + CStr(objExtrudeIn.LineSegments(i).y2 / ConvFactor))
+                WriteLine(CStrInvariant(objExtrudeIn.LineSegments(i).x1 / ConvFactor) + ", " + CStrInvariant(objExtrudeIn.LineSegments(i).y1 / ConvFactor) + ",")
+                WriteLine(CStrInvariant(objExtrudeIn.LineSegments(i).x2 / ConvFactor) + ", " + CStrInvariant(objExtrudeIn.LineSegments(i).y2 / ConvFactor))
             Else
-                WriteLine(CStr(objExtrudeIn.LineSegments(i).x1 / ConvFactor) + ", " + CStr(objExtrudeIn.LineSegments(i).y1 / ConvFactor) + ",")
+                WriteLine(CStrInvariant(objExtrudeIn.LineSegments(i).x1 / ConvFactor) + ", " + CStrInvariant(objExtrudeIn.LineSegments(i).y1 / ConvFactor) + ",")
             End If
         Next
         WriteLine(")")
@@ -949,7 +961,7 @@ Public Class clsUDTIDF4
         WriteLine("Entity_ID (" + GetID() + "),")
         WriteLine("Line_Font (""Solid""),")
         WriteLine("XY_Loc (0.0, 0.0),")
-        WriteLine("Radius (" + CStr(objExtrudeIn.LineSegments(0).Diameter / 2 / ConvFactor) + "),")
+        WriteLine("Radius (" + CStrInvariant(objExtrudeIn.LineSegments(0).Diameter / 2 / ConvFactor) + "),")
         WriteLine(")        /* End Circle */")
         TabIn()
 
@@ -982,8 +994,14 @@ Public Class clsUDTIDF4
         Return "#" + CStr(AutoID)
     End Function
     ''' <summary>
-    ''' The decimal separator of the current culture. CStr uses the same culture when it formats the
-    ''' numbers written to the file.
+    ''' Numbers are written with a decimal point in any culture, as the lists of the file are
+    ''' separated by commas.
+    ''' </summary>
+    Private Function CStrInvariant(ByVal Value As Double) As String
+        Return Value.ToString(Globalization.CultureInfo.InvariantCulture)
+    End Function
+    ''' <summary>
+    ''' The decimal separator of the current culture. The numbers written to the file do not use it.
     ''' </summary>
     Private ReadOnly Property DecimalSymbol() As String
         Get

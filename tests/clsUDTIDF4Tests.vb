@@ -5,8 +5,8 @@
 Public Class clsUDTIDF4Tests
     Private Shared Function Export(ByVal objRevisions As clsECADRevisions, Optional ByVal Units As Integer = 0) As String()
         clsOptions.Instance.ExportUnits = Units
-        ' Numbers are written in the current culture; the expected lines use a decimal point.
-        Threading.Thread.CurrentThread.CurrentCulture = Globalization.CultureInfo.InvariantCulture
+        ' A culture with a decimal comma: the file must still hold decimal points.
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
         Dim FileName As String = Path.GetTempFileName()
         Assert.True(New clsUDTIDF4().UDTtoIDF4file(objRevisions, FileName))
         Dim Lines As String() = File.ReadAllLines(FileName).Select(Function(l) l.Trim()).ToArray()
@@ -61,13 +61,13 @@ Public Class clsUDTIDF4Tests
         Dim objBoard As clsBoard = objRevisions.objECAD.Boards(0)
         objBoard.Instances.Add(New clsInstance With {.PartNumber = "PCB-1"})
         objBoard.Shape.Extrusions.Add(Circle(4, clsExtrusion.enmExtrudeType.Hole))
-        objBoard.Notes.Add(New clsNote With {.Text = "note", .Height = 2})
+        objBoard.Notes.Add(New clsNote With {.Text = "Board note, rev A", .Height = 2})
         objBoard.CompKeepIns.Add(WithShape(New clsKeepout, Square(10)))
         objBoard.RouteKeepOuts.Add(WithShape(New clsKeepout, Square(10)))
         objBoard.Pads.Add(WithShape(New clsPad, Circle(2)))
         objBoard.FilledAreas.Add(WithShape(New clsFilledArea, Square(10)))
         objBoard.Traces.Add(WithShape(New clsTrace, Square(10)))
-        objBoard.NonPlatedHoles.Add(WithShape(New clsHole, Circle(4)))
+        objBoard.NonPlatedHoles.Add(WithShape(New clsHole With {.customName = "MH 1"}, Circle(4)))
         objBoard.PlatedHoles.Add(WithShape(New clsHole, Circle(4)))
         Dim objPart As clsComponent = WithShape(New clsComponent With {.Name = "R", .PartNumber = "R-10K"}, Square(2))
         For Each RefDes As String In {"R1", "R2"}
@@ -84,8 +84,12 @@ Public Class clsUDTIDF4Tests
 
     <Fact>
     Public Sub ExportsEverySectionFromTheModel()
-        Dim Lines As String() = Export(NewModel())
-        For Each Expected As String In {"Elec_Part_Defs (1),", "Elec_Part_Insts (2),", "Mech_Part_Defs (1),", "Mech_Part_Insts (1),", "Board_Part_Defs (1),", "Owner_Name (""Owner""),", "Default_Units (""MM""),", "Notes(""rev A"")", "Comp_Part", "Part_Number (""PCB-1""),", "Refdes (""R2""),", "Properties (Part_Number (R-10K)),"}
+        Dim objRevisions As clsECADRevisions = NewModel()
+        objRevisions.objECAD.Boards(0).Name = ""
+        Dim Lines As String() = Export(objRevisions)
+        Assert.Equal(2, Lines.Count(Function(l) l = "Part_Name (""Board_Part""),"))
+        Assert.Matches("^Creation_Date_Time \(""\d{4}/\d\d/\d\d\.\d\d:\d\d:\d\d""\),$", Lines(6))
+        For Each Expected As String In {"Text_String (""Board note, rev A""),", "Properties (Custom_Name (""MH 1"")),", "Elec_Part_Defs (1),", "Elec_Part_Insts (2),", "Mech_Part_Defs (1),", "Mech_Part_Insts (1),", "Board_Part_Defs (1),", "Owner_Name (""Owner""),", "Default_Units (""MM""),", "Notes(""rev A"")", "Comp_Part", "Part_Number (""PCB-1""),", "Refdes (""R2""),", "Properties (Part_Number (""R-10K"")),"}
             Assert.Contains(Expected, Lines)
         Next
         Assert.Equal({1, 3, 1, 3, 1, 1, 1, 1, 1, 1, 1, 2, 1, 1},
@@ -152,7 +156,9 @@ Public Class clsUDTIDF4Tests
         Next
         objBoard.PlatedHoles.Add(WithShape(New clsHole, Circle(1)))
         objBoard.NonPlatedHoles.Add(WithShape(New clsHole, Circle(1)))
-        Dim Types As String() = Export(objRevisions).Where(Function(l) l.StartsWith("Type (")).Select(Function(l) l.Split(""""c)(1)).ToArray()
+        Dim Lines As String() = Export(objRevisions)
+        Assert.Equal(2, Lines.Count(Function(l) l = "Rotation (0.0),"))
+        Dim Types As String() = Lines.Where(Function(l) l.StartsWith("Type (")).Select(Function(l) l.Split(""""c)(1)).ToArray()
         Assert.Equal({"Unspecified", "Silkscreen_Top", "Silkscreen_Bottom", "Silkscreen_All", "Unspecified", "Bondwire", "Connector", "Pin", "Test", "Via", "Tooling", "Thru_Pin"}, Types)
     End Sub
 
@@ -161,6 +167,7 @@ Public Class clsUDTIDF4Tests
         Dim Lines As String() = Export(NewModel())
         Dim Parts As String() = Lines.SkipWhile(Function(l) l <> "Electrical_Part").ToArray()
         Assert.Equal({1, 2, 1, 1}, Blocks(Parts, "Shape", "Pin", "Mechanical_Part", "Mnt_Shape"))
+        Assert.StartsWith("),", Parts.TakeWhile(Function(l) Not l.StartsWith("Properties")).Last())
         Assert.Equal({"Pin_ID (""Pin 1""),", "Type (""Unspecified""),", "Pin_ID (""B""),", "Type (""Thru""),"}, Parts.SkipWhile(Function(l) l <> "Pins").TakeWhile(Function(l) Not l.StartsWith("Properties")).Where(Function(l) l.StartsWith("Pin_ID") Or l.StartsWith("Type")))
         Assert.Equal({"R1", "R2", "Unassigned"}, Lines.Where(Function(l) l.StartsWith("Refdes")).Skip(1).Select(Function(l) l.Split(""""c)(1)))
     End Sub
