@@ -1005,9 +1005,7 @@ Public Class clsUDTIDF4
     ''' </summary>
     Private ReadOnly Property DecimalSymbol() As String
         Get
-            Dim sInfo As System.Globalization.NumberFormatInfo
-            sInfo = System.Globalization.CultureInfo.CurrentCulture.NumberFormat()
-            Return sInfo.NumberDecimalSeparator
+            Return System.Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator
         End Get
     End Property
 
